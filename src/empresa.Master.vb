@@ -89,7 +89,7 @@ Public Class MasterPage
     End Sub
     Public Sub s_inicializarCultura()
         ' aqui se setea la cultura de la pagina, de esta forma los campos float y datetime se muestran segun el formato del pais
-        Dim t_cultura As New Globalization.CultureInfo(Threading.Thread.CurrentThread.CurrentUICulture.Name, True)
+        Dim t_cultura As New System.Globalization.CultureInfo(Threading.Thread.CurrentThread.CurrentUICulture.Name, True)
         Dim t_str_decimales As String = f_str_parametroGeneral("decimalesPrecios", "general", web.f_str_empresaActual())
         Dim t_str_decimalesFloat As String = f_str_parametroGeneral("decimalesFloat", "general", web.f_str_empresaActual())
         If IsNumeric(t_str_decimales) Then
