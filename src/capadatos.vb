@@ -1,4 +1,4 @@
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 
 Namespace Global.capadatos.samm_datos
     Friend Module bd
