@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="samm_web.firma" %>

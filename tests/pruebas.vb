@@ -1,0 +1,51 @@
+Imports MySqlConnector
+
+'Pruebas de los trabajos de shared/JOBS.md contra el sitio levantado por ./samm.sh test
+Public Class pruebas
+    Const s_str_sitio As String = "http://127.0.0.1:8080"
+
+    Shared Function f_obj_consultar(ByVal p_str_sql As String, ByVal ParamArray p_obj_valores() As Object) As Object
+        Using t_cnn As New MySqlConnection("Server=127.0.0.1;Port=3307;User Id=samm;Password=samm;Database=samm")
+            Dim t_cmd As New MySqlCommand(p_str_sql, t_cnn)
+            For t_int_i As Integer = 0 To p_obj_valores.Length - 1
+                t_cmd.Parameters.AddWithValue("@p" & t_int_i, p_obj_valores(t_int_i))
+            Next
+            t_cnn.Open()
+            Return t_cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    Shared Function f_str_pedir(ByVal p_http As HttpClient, ByVal p_str_ruta As String) As String
+        Return p_http.GetStringAsync(s_str_sitio & p_str_ruta).Result
+    End Function
+
+    Shared Function f_rsp_firmar(ByVal p_by_adjuntos() As Byte, ByVal p_int_objeto As Integer, ByVal p_str_usuario As String) As HttpResponseMessage
+        Dim t_str_xml As String = "<soap:Envelope xmlns:soap='http://schemas.xmlsoap.org/soap/envelope/'><soap:Body><f_str_firmarObjeto xmlns='http://firmas.example/'>" &
+            "<p_by_adjuntos>" & Convert.ToBase64String(p_by_adjuntos) & "</p_by_adjuntos><p_str_tabla>prueba</p_str_tabla><p_int_idObjeto>" & p_int_objeto &
+            "</p_int_idObjeto><p_int_usuario>" & p_str_usuario & "</p_int_usuario></f_str_firmarObjeto></soap:Body></soap:Envelope>"
+        Dim t_cnt As New StringContent(t_str_xml, Text.Encoding.UTF8, "text/xml")
+        t_cnt.Headers.Add("SOAPAction", """http://firmas.example/f_str_firmarObjeto""")
+        Return New HttpClient().PostAsync(s_str_sitio & "/firma.asmx", t_cnt).Result
+    End Function
+
+    <Fact>
+    Sub firma_dosAdjuntos_dosFirmasGuardadas()
+        Dim t_int_objeto As Integer = Environment.TickCount And &HFFFFFF
+        Dim t_str_firmas = {New Byte() {1, 2, 3}, New Byte() {1, 2, 4}}.Select(
+            Function(a) Text.RegularExpressions.Regex.Match(f_rsp_firmar(a, t_int_objeto, "7").Content.ReadAsStringAsync().Result,
+                                                            "<f_str_firmarObjetoResult>(.+)</f_str_firmarObjetoResult>").Groups(1).Value).ToArray()
+        Assert.NotEqual("", t_str_firmas(0))
+        Assert.NotEqual(t_str_firmas(0), t_str_firmas(1))
+        Assert.Equal(2L, f_obj_consultar("SELECT COUNT(*) FROM firma WHERE tabla = 'prueba' AND objeto = @p0 AND usuario = 7 AND fecha IS NOT NULL AND firma IN (@p1, @p2)",
+                                         t_int_objeto, t_str_firmas(0), t_str_firmas(1)))
+    End Sub
+
+    <Fact>
+    Sub firma_usuarioNoNumerico_fallaSinGuardar()
+        Dim t_rsp As HttpResponseMessage = f_rsp_firmar({1}, -5, "x")
+        Assert.Equal(Net.HttpStatusCode.InternalServerError, t_rsp.StatusCode)
+        Assert.Contains("faultstring", t_rsp.Content.ReadAsStringAsync().Result)
+        Assert.Equal(0L, f_obj_consultar("SELECT COUNT(*) FROM firma WHERE objeto = -5"))
+    End Sub
+
+End Class
