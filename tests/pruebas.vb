@@ -48,4 +48,40 @@ Public Class pruebas
         Assert.Equal(0L, f_obj_consultar("SELECT COUNT(*) FROM firma WHERE objeto = -5"))
     End Sub
 
+    <Fact>
+    Sub pagina_inicio_colorScriptsEstilosDecimales()
+        Dim t_str_html As String = f_str_pedir(New HttpClient(), "/forms/ejemplo/ejemplo.aspx")
+        Assert.Equal(5, Text.RegularExpressions.Regex.Matches(t_str_html, "background-color:#3366cc").Count)
+        For Each t_str_archivo In {"js/interfaz/general.js", "js/interfaz/movertabla.js", "js/interfaz/formularios.js", "css/samm.css", "css/css.css"}
+            Assert.Matches("../../" & t_str_archivo & "\?\d+\.\d+\.\d+\.\d+", t_str_html)
+        Next
+        Assert.Contains("1.500 ", t_str_html)
+        Assert.Matches("1\.5000\D", t_str_html)
+    End Sub
+
+    <Fact>
+    Sub pagina_sinColorModulo_y_decimalesNoNumericos()
+        Assert.Equal(5, Text.RegularExpressions.Regex.Matches(f_str_pedir(New HttpClient(), "/stubs/ingreso.aspx?usuario=1"), "background-color:#aaaaaa").Count)
+        f_obj_consultar("UPDATE gen_config SET valor = 'x' WHERE nombre = 'decimalesFloat'")
+        Try
+            Assert.Contains("1.50 ", f_str_pedir(New HttpClient(), "/forms/ejemplo/ejemplo.aspx"))
+        Finally
+            f_obj_consultar("UPDATE gen_config SET valor = '3' WHERE nombre = 'decimalesFloat'")
+        End Try
+    End Sub
+
+    <Fact>
+    Sub titulo_deRecursos_o_dePagina()
+        Assert.Matches("<title>\s*Ejemplo-SAMM\s*</title>", f_str_pedir(New HttpClient(), "/forms/ejemplo/ejemplo.aspx"))
+        Assert.Matches("<title>\s*Ingreso-SAMM\s*</title>", f_str_pedir(New HttpClient(), "/stubs/ingreso.aspx?usuario=1"))
+    End Sub
+
+    <Fact>
+    Sub scripts_bloqueAlInicio_y_alFinal()
+        Dim t_str_html As String = f_str_pedir(New HttpClient(), "/forms/ejemplo/ejemplo.aspx")
+        Dim t_mt = Text.RegularExpressions.Regex.Match(t_str_html, "a_str_contenedor='\w*cph_general_'")
+        Assert.True(t_mt.Success)
+        Assert.InRange(t_str_html.IndexOf("var a_bln_fin=true;"), t_mt.Index, Integer.MaxValue)
+    End Sub
+
 End Class
