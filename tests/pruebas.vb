@@ -84,4 +84,44 @@ Public Class pruebas
         Assert.InRange(t_str_html.IndexOf("var a_bln_fin=true;"), t_mt.Index, Integer.MaxValue)
     End Sub
 
+    Shared Function f_http_ingresar(ByVal p_cck As Net.CookieContainer, ByVal p_int_usuario As Integer) As HttpClient
+        Dim t_http As New HttpClient(New HttpClientHandler With {.CookieContainer = p_cck})
+        f_str_pedir(t_http, "/stubs/ingreso.aspx?usuario=" & p_int_usuario)
+        Return t_http
+    End Function
+
+    <Fact>
+    Sub sesion_actividad_y_vencimiento()
+        Dim t_http As HttpClient = f_http_ingresar(New Net.CookieContainer, 41)
+        Dim t_int_id = f_obj_consultar("SELECT MAX(id) FROM seg_sesion WHERE usuario = 41")
+        Assert.IsType(Of DBNull)(f_obj_consultar("SELECT actividad FROM seg_sesion WHERE id = @p0", t_int_id))
+        f_str_pedir(t_http, "/forms/ejemplo/ejemplo.aspx")
+        Assert.IsType(Of DateTime)(f_obj_consultar("SELECT actividad FROM seg_sesion WHERE id = @p0", t_int_id))
+
+        f_obj_consultar("UPDATE gen_config SET valor = '-1' WHERE nombre = 'timeoutinactividad'")
+        Try
+            f_str_pedir(t_http, "/forms/ejemplo/ejemplo.aspx")
+            Dim t_rsp = t_http.GetAsync(s_str_sitio & "/forms/ejemplo/ejemplo.aspx").Result
+            Assert.Equal("/forms/publica/logout.aspx", t_rsp.RequestMessage.RequestUri.AbsolutePath)
+        Finally
+            f_obj_consultar("UPDATE gen_config SET valor = '20' WHERE nombre = 'timeoutinactividad'")
+        End Try
+    End Sub
+
+    <Fact>
+    Sub sesion_porTicket_y_sinIngresar()
+        Dim t_cck As New Net.CookieContainer
+        f_http_ingresar(t_cck, 42)
+        Dim t_cck_ticket As New Net.CookieContainer
+        For Each t_ck As Net.Cookie In t_cck.GetCookies(New Uri(s_str_sitio))
+            If t_ck.Name <> "ASP.NET_SessionId" Then t_cck_ticket.Add(t_ck)
+        Next
+        f_obj_consultar("UPDATE seg_sesion SET actividad = NULL")
+
+        f_str_pedir(New HttpClient(), "/forms/ejemplo/ejemplo.aspx")
+        Assert.Equal(0L, f_obj_consultar("SELECT COUNT(*) FROM seg_sesion WHERE actividad IS NOT NULL"))
+
+        f_str_pedir(New HttpClient(New HttpClientHandler With {.CookieContainer = t_cck_ticket}), "/forms/ejemplo/ejemplo.aspx")
+        Assert.Equal(1L, f_obj_consultar("SELECT COUNT(*) FROM seg_sesion WHERE actividad IS NOT NULL AND usuario = 42"))
+    End Sub
 End Class
