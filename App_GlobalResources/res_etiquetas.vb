@@ -1,9 +1,7 @@
-Namespace Global.Resources
-    Public Class res_etiquetas
-        Public Shared ReadOnly Property tituloPagina As String
-            Get
-                Return New Global.System.Resources.ResourceManager("Resources.res_etiquetas", GetType(res_etiquetas).Assembly).GetString("tituloPagina")
-            End Get
-        End Property
-    End Class
-End Namespace
+Public Class res_etiquetas
+    Public Shared ReadOnly Property tituloPagina As String
+        Get
+            Return New System.Resources.ResourceManager("Resources.res_etiquetas", GetType(res_etiquetas).Assembly).GetString("tituloPagina")
+        End Get
+    End Property
+End Class

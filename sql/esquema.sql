@@ -1,4 +1,4 @@
-CREATE DATABASE IF NOT EXISTS samm CHARACTER SET utf8;
+CREATE DATABASE IF NOT EXISTS samm;
 USE samm;
 CREATE USER IF NOT EXISTS samm@'127.0.0.1' IDENTIFIED BY 'samm';
 GRANT ALL ON samm.* TO samm@'127.0.0.1';
@@ -6,5 +6,5 @@ CREATE TABLE IF NOT EXISTS gen_config (nombre VARCHAR(50), seccion VARCHAR(50), 
 INSERT IGNORE INTO gen_config VALUES ('decimalesPrecios', 'general', '4'), ('decimalesFloat', 'general', '3'), ('timeoutinactividad', 'seguridad', '20');
 CREATE TABLE IF NOT EXISTS gui_funcionalidad (ruta VARCHAR(200) PRIMARY KEY, color VARCHAR(20));
 INSERT IGNORE INTO gui_funcionalidad VALUES ('/forms/ejemplo/ejemplo.aspx', '#3366cc');
-CREATE TABLE IF NOT EXISTS seg_sesion (id INT AUTO_INCREMENT PRIMARY KEY, sesion VARCHAR(100), usuario INT, inicio DATETIME, actividad DATETIME);
-CREATE TABLE IF NOT EXISTS firma (id INT AUTO_INCREMENT PRIMARY KEY, tabla VARCHAR(100), objeto INT, usuario INT, fecha DATETIME, firma VARCHAR(100));
+CREATE TABLE IF NOT EXISTS seg_sesion (id INT AUTO_INCREMENT PRIMARY KEY, sesion VARCHAR(100), usuario INT, actividad DATETIME);
+CREATE TABLE IF NOT EXISTS firma (tabla VARCHAR(100), objeto INT, usuario INT, fecha DATETIME, firma VARCHAR(100));

@@ -6,15 +6,13 @@ Namespace Global.samm_logica
     End Module
 
     Public Module cn_web
-        'direccion del sitio, la fija la pagina maestra en cada pedido
         Public Property f_str_sitioWeb As String
     End Module
 
     Public Module cn_servidor
         Public Function f_str_parametroGeneral(ByVal p_str_nombre As String, ByVal p_str_seccion As String, ByVal p_str_empresa As String) As String
             Dim t_dtt As DataTable = capadatos.samm_datos.bd.f_dtt_consultar("SELECT valor FROM gen_config WHERE nombre = @p0 AND seccion = @p1", p_str_empresa, p_str_nombre, p_str_seccion)
-            If t_dtt.Rows.Count = 0 Then Return ""
-            Return CStr(t_dtt.Rows(0)("valor"))
+            Return If(t_dtt.Rows.Count = 0, "", t_dtt.Rows(0)("valor"))
         End Function
     End Module
 

@@ -9,8 +9,7 @@ Namespace web
         End Function
 
         Public Function f_bln_sesionVencida(ByVal p_obj_sesion As Object) As Boolean
-            Dim t_obj_cierre As Object = HttpContext.Current.Session("samm_horaCierreSesion")
-            Return p_obj_sesion IsNot Nothing AndAlso t_obj_cierre IsNot Nothing AndAlso Now > t_obj_cierre
+            Return p_obj_sesion IsNot Nothing AndAlso Now > If(HttpContext.Current.Session("samm_horaCierreSesion"), Date.MaxValue)
         End Function
 
         Public Function f_bol_usuarioEstaAutenticado() As Boolean

@@ -1,3 +1,2 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="samm_web.logout" %>
-<!DOCTYPE html>
 <html><body>Sesion finalizada</body></html>
