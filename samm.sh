@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 R=$PWD D=$PWD/.run
 
 detener() {
-    kill $(cat $D/*.pid) && rm $D/*.pid
+    kill $(cat $D/*.pid) && rm -f $D/*.pid
     [ -S $D/db.sock ] && mariadb-admin -S $D/db.sock shutdown
 }
 
