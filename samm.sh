@@ -1,5 +1,4 @@
 #!/bin/bash
-# ./samm.sh test|start|stop, ver README.md
 set -e
 cd "$(dirname "$0")"
 R=$PWD D=$PWD/.run

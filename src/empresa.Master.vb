@@ -132,7 +132,7 @@ Public Class MasterPage
 
     Sub s_validarEstadoSesion()
         If web.f_bln_sesionVencida(HttpContext.Current.Session("samm_sesion")) Then
-            Response.Redirect("~/forms/publica/logout.aspx?m=1&url=" & Request.RawUrl)
+            Response.Redirect("~/forms/publica/logout.aspx?m=1&url=" & Server.UrlEncode(Request.RawUrl))
         Else
             Me.s_mantenerSesion()
         End If

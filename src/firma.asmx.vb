@@ -13,6 +13,8 @@ Public Class firma
                                        ByVal p_int_usuario As String) As String
         Dim t_str_res As String = ""
 
+        If Not web.f_bol_usuarioEstaAutenticado() OrElse web.f_int_usuarioActual() <> CInt(p_int_usuario) Then Throw New UnauthorizedAccessException()
+
         t_obj_firmas = samcore.FabricaFirmas.f_obj_obtenerFirma("01", CInt(p_int_usuario))
 
         t_str_res = t_obj_firmas.f_str_firmarObjeto(p_int_idObjeto, p_str_tabla, "", p_by_adjuntos, False, "", "")
