@@ -11,14 +11,10 @@ Public Class firma
     <WebMethod()> _
     Public Function f_str_firmarObjeto(ByVal p_by_adjuntos() As Byte, ByVal p_str_tabla As String, ByVal p_int_idObjeto As Integer,
                                        ByVal p_int_usuario As String) As String
-        Dim t_str_res As String = ""
-
         If Not web.f_bol_usuarioEstaAutenticado() OrElse web.f_int_usuarioActual() <> CInt(p_int_usuario) Then Throw New UnauthorizedAccessException()
 
         t_obj_firmas = samcore.FabricaFirmas.f_obj_obtenerFirma("01", CInt(p_int_usuario))
 
-        t_str_res = t_obj_firmas.f_str_firmarObjeto(p_int_idObjeto, p_str_tabla, "", p_by_adjuntos, False, "", "")
-
-        Return t_str_res
+        Return t_obj_firmas.f_str_firmarObjeto(p_int_idObjeto, p_str_tabla, "", p_by_adjuntos, False, "", "")
     End Function
 End Class
